@@ -553,7 +553,8 @@ Public Class ClassBBloggerUpd
         UploadInfo = ""
         Try
             If ReteDisponibile() = True Then
-                Dim uriVar As String = "https://www.radioclub.example/bbupd.txt"
+                Dim uriVar As String = LeggeFileIniBBLogger("MainConfiguration", "UpdateInfoUrl")
+                If uriVar = "" Then uriVar = "https://www.radioclub.example/bbupd.txt"
                 Dim DataSiteNet As WebClient = New WebClient
                 Dim MyStream As Stream = DataSiteNet.OpenRead(uriVar)
 

@@ -101,7 +101,7 @@ Public Class FormAutoDownload
                         LoadDBfile.fileName = "File BBLogger " & BBLupgrade.GetResource("StringFileavl") & " : " & dbName
                     End If
                 Else
-                    FileCurr = Application.StartupPath & "\" & "BBlogger" & ".exe"
+                    FileCurr = Application.StartupPath & "\" & dbName & ".exe"
                     If File.Exists(FileCurr) Then
                         Dim curr As System.Reflection.Assembly = System.Reflection.Assembly.LoadFile(FileCurr)
                         Dim ver As Int16 = Val(curr.FullName.Split(",")(1).Replace("Version=", "").Trim.Replace(".", ""))
@@ -474,7 +474,9 @@ Public Class FormAutoDownload
 
             DownLoader = New WebClient
 
-            Dim Uri As System.Uri = New System.Uri("https://www.updates.example/upd/" & FileNameToDownload)
+            Dim UpdateFilesUrl As String = LeggeFileIniBBLogger("MainConfiguration", "UpdateFilesUrl")
+            If UpdateFilesUrl = "" Then UpdateFilesUrl = "https://www.updates.example/upd/"
+            Dim Uri As System.Uri = New System.Uri(UpdateFilesUrl & FileNameToDownload)
 
             'Avvio download sul direttorio dell'applicazione
             'Nella sub di completamento download avverà la copia del file sulla directory dedicata.
