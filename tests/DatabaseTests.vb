@@ -14,6 +14,7 @@ Public Class DatabaseTests
         File.Delete(Path.Combine(Folder(), "FilesAward/MIA.mdb"))
         Dim ref As New ClassBBloggerUpd.IslandRef With {.MIA = "MI-001", .DXCC = "I", .IOTA = "EU-028", .LOCAL = "", .ISLAND_NAME = "Capri", .COMMENT = ""}
         Assert.Equal(ClassBBloggerUpd.SqlState.ExecSqlUnknow, upd.WriteReferenceMia(ref))
+        Assert.False(File.Exists(Path.Combine(Folder(), "FilesAward/MIA.mdb")))
         MakeDb("FilesAward/MIA.mdb", "CREATE TABLE mia (dxcc TEXT, codice TEXT, iota TEXT, awd TEXT, nome TEXT, notes TEXT)")
         Assert.Equal(ClassBBloggerUpd.SqlState.ExecSqlOK, upd.WriteReferenceMia(ref))
         Assert.Equal(ClassBBloggerUpd.SqlState.ExecSqlDuplicate, upd.WriteReferenceMia(ref))
@@ -21,6 +22,19 @@ Public Class DatabaseTests
         Assert.Equal(ClassBBloggerUpd.SqlState.ExecSqlOK, upd.WriteReferenceMia(ref))
         Assert.Equal("Isola di Capri", Query("FilesAward/MIA.mdb", "SELECT nome FROM mia WHERE codice=@p0", "MI-001"))
         Assert.Equal(1L, Query("FilesAward/MIA.mdb", "SELECT count(*) FROM mia"))
+    End Sub
+
+    <Fact>
+    Public Sub LogDatabaseIsWrittenAndRead()
+        MakeDb("FilesDatabase/db_log.mdb", "CREATE TABLE mymanagers (call TEXT, manag TEXT, anno TEXT, info TEXT)")
+        Dim upd As New ClassBBloggerUpd
+        Assert.Equal(ClassBBloggerUpd.SqlState.ExecSqlOK, upd.ExecSqlOnDBLog("INSERT INTO mymanagers VALUES (" & CTsql("IK1ABC") & "," & CTsql("IZ1XYZ") & ",'','')"))
+        Assert.Equal(ClassBBloggerUpd.SqlState.ExecSqlError, upd.ExecSqlOnDBLog("INSERT INTO missing VALUES (1)"))
+        Dim reader As Object = Nothing
+        Assert.Equal(ClassBBloggerUpd.SqlState.ExecSqlOK, upd.OpenReaderOnDataBase("SELECT manag FROM mymanagers", reader))
+        Assert.True(reader.Read())
+        Assert.Equal("IZ1XYZ", reader("manag"))
+        upd.CloseDBLog()
     End Sub
 
     <Fact>
