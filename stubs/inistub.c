@@ -61,7 +61,7 @@ int GetPrivateProfileString(const char *app, const char *key, const char *def,
 int WritePrivateProfileString(const char *app, const char *key, const char *value, const char *file) {
     char *path = unix_path(file), *text = NULL, *out, *line, *next, *name, copy[4096];
     size_t len = 0, cap;
-    int in_section = 0, seen = 0, done = 0;
+    int in_section = 0, seen = 0, done = 0, written = 0;
     FILE *f = fopen(path, "r");
     if (f) {
         fseek(f, 0, SEEK_END);
@@ -102,8 +102,11 @@ int WritePrivateProfileString(const char *app, const char *key, const char *valu
     }
     f = fopen(path, "w");
     free(path);
-    if (f) { fputs(out, f); fclose(f); }
+    if (f) {
+        written = fputs(out, f) >= 0;
+        written = fclose(f) == 0 && written;
+    }
     free(text);
     free(out);
-    return f != NULL;
+    return written;
 }
