@@ -5,11 +5,12 @@
 # Usage: bash stubs/start.sh FOLDER   (PORT=8642 by default)
 set -eu
 folder=$(cd "${1:?usage: bash stubs/start.sh FOLDER-WITH-bbupd.txt-AND-ZIPS}" && pwd)
-url=http://127.0.0.1:${PORT:-8642}/
+port=${PORT:-8642}
+url=http://127.0.0.1:$port/
 top=$(cd "$(dirname "$0")/.." && pwd)
 out=$top/002_BBloggerUpgrade/src/bin/Debug/net48
 dotnet build "$top/002_BBloggerUpgrade/src/BBloggerUpgrade.vbproj" -nologo -v q
-python3 -m http.server "${PORT:-8642}" --bind 127.0.0.1 --directory "$folder" >/dev/null 2>&1 &
+python3 -m http.server "$port" --bind 127.0.0.1 --directory "$folder" >/dev/null 2>&1 &
 server=$!
 trap 'kill $server' EXIT
 python3 - "$out" "$url" <<'PY'
