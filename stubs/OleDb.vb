@@ -106,6 +106,10 @@ Namespace Global.System.Data.OleDb
             Return Reader.Read()
         End Function
 
+        Public Sub Close()
+            Reader.Close()
+        End Sub
+
     End Class
 
 End Namespace

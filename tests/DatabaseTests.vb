@@ -35,6 +35,8 @@ Public Class DatabaseTests
         Assert.True(reader.Read())
         Assert.Equal("IZ1XYZ", reader("manag"))
         upd.CloseDBLog()
+        File.Delete(Path.Combine(Folder(), "FilesDatabase/db_log.mdb"))
+        Assert.Equal(ClassBBloggerUpd.SqlState.ExecSqlError, New ClassBBloggerUpd().ExecSqlOnDBLog("DELETE FROM mymanagers"))
     End Sub
 
     <Fact>

@@ -46,9 +46,10 @@ Public Class UpdateTests
         ScriviFileIniBBlogger("MainConfiguration", "UpdateFilesUrl", url)
         Served("bbupd.txt") = Text.Encoding.ASCII.GetBytes(String.Join(vbCrLf,
             "<IOTA>20260101<", "<NEWONE>20260101<", "<MANAGER>20260101<", "<OLDAWARD>20260101<",
-            "<BBOLD>20260101<", "<BBTEST>20260101<", "<BBLOGGER>1000<"))
+            "<BBOLD>20260101<", "<BBTEST>20260101<", "<BBLOGGER>100001<"))
 
-        ' Here: IOTA, MANAGER and BBOLD older, NEWONE missing; OLDAWARD and BBTEST newer; BBLOGGER 1.0.0.0.
+        ' Here: IOTA, MANAGER and BBOLD older, NEWONE missing; OLDAWARD and BBTEST newer; BBLOGGER is the
+        ' VB runtime, 10.0.0.0, whose digits 100000 pass a 16-bit integer.
         MakeDb("FilesAward/IOTA.mdb", "CREATE TABLE IOTA (ID INTEGER)", "INSERT INTO IOTA VALUES (1), (2), (3)")
         MakeDb("FilesAward/OLDAWARD.mdb", "CREATE TABLE OLDAWARD (ID INTEGER)")
         MakeDb("FilesDatabase/MANAGER.mdb", "CREATE TABLE managers (call TEXT, manag TEXT, anno TEXT, info TEXT, info2 TEXT)")
@@ -60,7 +61,7 @@ Public Class UpdateTests
         Next
         File.WriteAllText(Path.Combine(Folder(), "BBOLD.dll"), "old")
         File.WriteAllText(Path.Combine(Folder(), "BBTEST.dll"), "test")
-        File.Copy(GetType(ClassBBloggerUpd).Assembly.Location, Path.Combine(Folder(), "BBLOGGER.exe"), True)
+        File.Copy(GetType(Constants).Assembly.Location, Path.Combine(Folder(), "BBLOGGER.exe"), True)
         For Each older As String In {"FilesAward/IOTA.mdb", "FilesDatabase/MANAGER.mdb", "BBOLD.dll"}
             File.SetLastWriteTime(Path.Combine(Folder(), older), New Date(2025, 1, 1))
         Next
@@ -96,9 +97,10 @@ Public Class UpdateTests
     Public Sub ListsTheFilesNewerThereOrMissingHere()
         OpenWindow()
         Assert.Equal({"File Database available : IOTA", "File Database available : NEWONE",
-                      "File Database available : MANAGER", "File BBLogger available : BBOLD"},
+                      "File Database available : MANAGER", "File BBLogger available : BBOLD",
+                      "File BBLogger <100001> available : BBLOGGER"},
                      Window.CheckFile.Items.Cast(Of String)().ToArray())
-        Assert.Equal(4, Window.CheckFile.CheckedItems.Count)
+        Assert.Equal(5, Window.CheckFile.CheckedItems.Count)
     End Sub
 
     <Fact>
@@ -129,6 +131,24 @@ Public Class UpdateTests
         Assert.Equal(1L, Query("FilesDatabase/MANAGER.mdb", "SELECT count(*) FROM managers WHERE call=@p0", "EA1AA"))
         Assert.False(File.Exists(Path.Combine(Folder(), "FilesAward/NEWONE.mdb")))
         Assert.False(File.Exists(Path.Combine(Folder(), "NEWONE.zip")))
+    End Sub
+
+    <Fact>
+    Public Sub AFailedLibraryUpdateIsReported()
+        Dim library(1999) As Byte
+        Call New Random(7).NextBytes(library)
+        Served("BBOLD.zip") = Zip("BBOLD.dll", library)
+        For minute As Integer = 0 To 2
+            File.WriteAllText(Path.Combine(Folder(), "BBOLD_" & Now.AddMinutes(minute).ToString("yyyyMMddHHmm") & ".dll"), "kept")
+        Next
+
+        OpenWindow()
+        Window.BtnOk.PerformClick()
+        Dim report As String() = Window.ListBox1.Items.Cast(Of String)().ToArray()
+        Window.Close()
+
+        Assert.Contains(report, Function(line) line.StartsWith("BBOLD.zip > "))
+        Assert.Equal("old", File.ReadAllText(Path.Combine(Folder(), "BBOLD.dll")))
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

@@ -168,6 +168,8 @@ Public Class ClassBBloggerUpd
                 Using cmdSql As New System.Data.OleDb.OleDbCommand(ParSql, ObjConDBLog)
                     cmdSql.ExecuteNonQuery()
                 End Using
+            Else
+                ExecSqlOnDBLog = SqlState.ExecSqlError
             End If
         Catch ex As Exception
             ExecSqlOnDBLog = SqlState.ExecSqlError
@@ -295,7 +297,7 @@ Public Class ClassBBloggerUpd
                             If ReaderLocal("dxcc") & "" = Pr.DXCC And _
                             ReaderLocal("iota") & "" = Pr.IOTA And _
                             ReaderLocal("awd") & "" = Pr.LOCAL And _
-                            ReaderLocal("nome") & "" = Pr.ISLAND_NAME And _
+                            ReaderLocal("nome") & "" = Pr.ISLAND_NAME.Replace("?", "'") And _
                             ReaderLocal("notes") & "" = Pr.COMMENT Then
 
                                 WriteReferenceMia = SqlState.ExecSqlDuplicate
@@ -329,7 +331,7 @@ Public Class ClassBBloggerUpd
                         StrSQL = StrSQL & CTsql(Pr.MIA) & ","
                         StrSQL = StrSQL & CTsql(Pr.IOTA) & ","
                         StrSQL = StrSQL & CTsql(Pr.LOCAL) & ","
-                        StrSQL = StrSQL & CTsql(Pr.ISLAND_NAME) & ","
+                        StrSQL = StrSQL & CTsql(Pr.ISLAND_NAME.Replace("?", "'")) & ","
                         StrSQL = StrSQL & CTsql(Pr.COMMENT) & ")"
 
                         Using cmdSql As New System.Data.OleDb.OleDbCommand(StrSQL, ObjConDBAward)
@@ -443,9 +445,11 @@ Public Class ClassBBloggerUpd
                     End While
 
                 End If
+                ReaderLocal.Close()
                 ReaderLocal = Nothing
 
             End If
+            CloseDBLog()
 
         Catch ex As Exception
         End Try
@@ -538,6 +542,7 @@ Public Class ClassBBloggerUpd
                     sql = sql & CTsql(ParManager.ManagerInfo) & ")"
                     ExecSqlOnDBLog(sql)
                 End If
+                ReaderLocal.Close()
             End If
             ReaderLocal = Nothing
 
@@ -555,15 +560,18 @@ Public Class ClassBBloggerUpd
             If ReteDisponibile() = True Then
                 Dim uriVar As String = LeggeFileIniBBLogger("MainConfiguration", "UpdateInfoUrl")
                 If uriVar = "" Then uriVar = "https://www.radioclub.example/bbupd.txt"
-                Dim DataSiteNet As WebClient = New WebClient
-                Dim MyStream As Stream = DataSiteNet.OpenRead(uriVar)
+                Using DataSiteNet As WebClient = New WebClient
+                    Using MyStream As Stream = DataSiteNet.OpenRead(uriVar)
 
-                Dim MyStreamReader As New StreamReader(MyStream)
-                Dim RetStr As String = MyStreamReader.ReadToEnd()
-                MyStream.Close()
-                MyStreamReader.Close()
-                UploadInfo = RetStr
-                DataSiteNet.Dispose()
+                        Using MyStreamReader As New StreamReader(MyStream)
+                            Dim RetStr As String = MyStreamReader.ReadToEnd()
+                            MyStream.Close()
+                            MyStreamReader.Close()
+                            UploadInfo = RetStr
+                            DataSiteNet.Dispose()
+                        End Using
+                    End Using
+                End Using
             End If
 
         Catch ex As Exception

@@ -104,8 +104,8 @@ Public Class FormAutoDownload
                     FileCurr = Application.StartupPath & "\" & dbName & ".exe"
                     If File.Exists(FileCurr) Then
                         Dim curr As System.Reflection.Assembly = System.Reflection.Assembly.LoadFile(FileCurr)
-                        Dim ver As Int16 = Val(curr.FullName.Split(",")(1).Replace("Version=", "").Trim.Replace(".", ""))
-                        Dim verServer As Int16 = Val(dateStr)
+                        Dim ver As Long = Val(curr.FullName.Split(",")(1).Replace("Version=", "").Trim.Replace(".", ""))
+                        Dim verServer As Long = Val(dateStr)
                         If verServer > ver Then
                             LoadDBfile.IsUpgrade = True
                             LoadDBfile.fileName = "File BBLogger " & "<" & verServer & "> " & BBLupgrade.GetResource("StringFileavl") & " : " & dbName
@@ -239,6 +239,11 @@ Public Class FormAutoDownload
             Dim percorso As String = Application.StartupPath & "\" & FileNameToDownload
             Dim fileName As String = FilePathToDownload & FileNameToDownload
 
+            If e.Error IsNot Nothing Then
+                File.Delete(percorso)
+                Throw e.Error
+            End If
+
             If File.Exists(fileName) = True Then
                 File.Delete(fileName)
             End If
@@ -271,6 +276,7 @@ Public Class FormAutoDownload
 
         Catch ex As Exception
 
+            ListBox1.Items.Add(FileNameToDownload & " > " & ex.Message)
             PBprogress.Value = 0
             LblInfo2.Text = ""
             inProgress = False
@@ -375,6 +381,8 @@ Public Class FormAutoDownload
 
         Catch ex As Exception
 
+            ListBox1.Items.Add(FileNameToDownload & " > " & ex.Message)
+
         End Try
 
         LblInfo2.Text = ""
@@ -424,7 +432,12 @@ Public Class FormAutoDownload
                     Threading.Thread.Sleep(1000)
                 End If
 
-                File.Copy(Sorgente, Destinazione)
+                Try
+                    File.Copy(Sorgente, Destinazione)
+                Catch When File.Exists(Application.StartupPath & "\" & DestinazioneDel)
+                    File.Copy(Application.StartupPath & "\" & DestinazioneDel, Destinazione, True)
+                    Throw
+                End Try
 
                 msg = BBLupgrade.GetResource("StrAggFilecompletato") & " > " & strFileAgg
 
@@ -445,6 +458,8 @@ Public Class FormAutoDownload
             End If
 
         Catch ex As Exception
+
+            ListBox1.Items.Add(FileNameToDownload & " > " & ex.Message)
 
         End Try
 

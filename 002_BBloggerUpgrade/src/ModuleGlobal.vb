@@ -56,10 +56,11 @@ Module ModuleGlobal
             '   A SITI INTERNAZIONALI TIPO GOOGLE
             esito = My.Computer.Network.IsAvailable
             If esito = False Then
-                Dim rete As New Ping
-                Dim resp As PingReply = rete.Send("www.google.com")
-                ' Status 0 is IPStatus.Success. A ping exception also leaves the result False.
-                If resp.Status = 0 Then esito = True
+                Using rete As New Ping
+                    Dim resp As PingReply = rete.Send("www.google.com")
+                    ' Status 0 is IPStatus.Success. A ping exception also leaves the result False.
+                    If resp.Status = 0 Then esito = True
+                End Using
             End If
         Catch ex As Exception
 
