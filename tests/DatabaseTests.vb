@@ -49,7 +49,6 @@ Public Class DatabaseTests
         Next
         Dim upd As New ClassBBloggerUpd
         upd.LoadPersonalManager()
-        upd.CloseDBLog()
         Assert.Equal(2L, Query("FilesDatabase/MANAGER.mdb", "SELECT count(*) FROM managers"))
         Assert.Equal(1L, Query("FilesDatabase/MANAGER.mdb", "SELECT count(*) FROM managers WHERE call=@p0 AND manag=@p1 AND info=@p2", "EA1AA", "EA1BB", "bureau"))
     End Sub
