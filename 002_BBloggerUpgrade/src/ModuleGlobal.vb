@@ -35,9 +35,8 @@ Module ModuleGlobal
 
     Public Sub ScriviFileIniBBlogger(LpAppName As String, LpKeyName As String, Value As String)
         Try
-            Dim ByResult As Short
             Dim Path As String = Application.StartupPath & "\BBLconfig.ini"
-            ByResult = WritePrivateProfileString(LpAppName, LpKeyName, Value, Path)
+            WritePrivateProfileString(LpAppName, LpKeyName, Value, Path)
         Catch ex As Exception
 
         End Try
@@ -58,8 +57,8 @@ Module ModuleGlobal
             If esito = False Then
                 Using rete As New Ping
                     Dim resp As PingReply = rete.Send("www.google.com")
-                    ' Status 0 is IPStatus.Success. A ping exception also leaves the result False.
-                    If resp.Status = 0 Then esito = True
+                    ' A ping exception also leaves the result False.
+                    If resp.Status = IPStatus.Success Then esito = True
                 End Using
             End If
         Catch ex As Exception
