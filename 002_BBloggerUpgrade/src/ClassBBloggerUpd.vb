@@ -182,29 +182,26 @@ Public Class ClassBBloggerUpd
         Try
             Dim StrSql As String = ""
 
-            With dbName
-                ' The name selects both the file opened and the table counted, and the two need
-                ' not match: ABBEYS counts tabellaabbazie and AWDDIRECTIONS counts AWDDIR.
-                Select Case dbName
+            ' The name selects both the file opened and the table counted, and the two need
+            ' not match: ABBEYS counts tabellaabbazie and AWDDIRECTIONS counts AWDDIR.
+            Select Case dbName
 
-                    Case "ABBEYS"
-                        StrSql = "SELECT count(ID) as N FROM tabellaabbazie"
+                Case "ABBEYS"
+                    StrSql = "SELECT count(ID) as N FROM tabellaabbazie"
 
-                    Case "DCI"
-                        StrSql = "SELECT count(ID) as N FROM DCI"
+                Case "DCI"
+                    StrSql = "SELECT count(ID) as N FROM DCI"
 
-                    Case "IOTA"
-                        StrSql = "SELECT count(ID) as N FROM IOTA"
+                Case "IOTA"
+                    StrSql = "SELECT count(ID) as N FROM IOTA"
 
-                    Case "AWDDIRECTIONS"
-                        StrSql = "SELECT count(ID) as N FROM AWDDIR"
-                        dbName = "AWDDIRECTIONS"
+                Case "AWDDIRECTIONS"
+                    StrSql = "SELECT count(ID) as N FROM AWDDIR"
 
-                    Case "IOCA"
-                        StrSql = "SELECT count(ID) as N FROM IOCA"
+                Case "IOCA"
+                    StrSql = "SELECT count(ID) as N FROM IOCA"
 
-                End Select
-            End With
+            End Select
 
             ' An unknown dbName leaves StrSql empty, so the reader fails and the count stays 0.
             ' The same 0 is returned on any error, so 0 does not prove an empty table.
@@ -470,8 +467,6 @@ Public Class ClassBBloggerUpd
 
             If ObjConManager.State = ConnectionState.Open Then
                 Dim ReaderLocal As System.Data.OleDb.OleDbDataReader = Nothing
-                sql = ""
-
                 sql = "select call,manag from managers where"
 
                 sql = sql & " call=" & CTsql(ParManager.ManagerCall) & " and"
@@ -523,7 +518,6 @@ Public Class ClassBBloggerUpd
         Dim sql As String
         Try
             Dim ReaderLocal As System.Data.OleDb.OleDbDataReader = Nothing
-            sql = ""
             sql = "select call,manag from mymanagers where"
             sql = sql & " call=" & CTsql(ParManager.ManagerCall) & " and"
             sql = sql & " manag=" & CTsql(ParManager.Manager)
@@ -564,11 +558,7 @@ Public Class ClassBBloggerUpd
                     Using MyStream As Stream = DataSiteNet.OpenRead(uriVar)
 
                         Using MyStreamReader As New StreamReader(MyStream)
-                            Dim RetStr As String = MyStreamReader.ReadToEnd()
-                            MyStream.Close()
-                            MyStreamReader.Close()
-                            UploadInfo = RetStr
-                            DataSiteNet.Dispose()
+                            UploadInfo = MyStreamReader.ReadToEnd()
                         End Using
                     End Using
                 End Using
