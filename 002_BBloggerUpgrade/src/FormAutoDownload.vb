@@ -313,7 +313,6 @@ Public Class FormAutoDownload
 
         Try
 
-            Dim FileAggiornato As String = ""
             Dim strFileAgg As String = FileNameToDownload.Replace(".zip", "")
             Dim percorso As String = Application.StartupPath & "\" & "TemporaryFile" & "\"
 
@@ -398,7 +397,6 @@ Public Class FormAutoDownload
 
         Try
 
-            Dim FileAggiornato As String = ""
             Dim strFileAgg As String = FileNameToDownload.Replace(".zip", "")
             Dim FileDel As String = ""
 
@@ -482,7 +480,6 @@ Public Class FormAutoDownload
                 DownLoader.Dispose()
             End If
 
-            FileNameToDownload = ""
             FileNameToDownload = ParFileNameToDownload & ".zip"
 
             PBprogress.Value = 0
